@@ -3,6 +3,9 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 
+' In a namespace of its own, so that ZenleVio's calls reach the board-number declarations of
+' ModSensoray.
+Namespace LayerCount
 ''' <summary>
 ''' Declarations of the mid2250 entry points that take a layer count or board number. The enum
 ''' values and the structure layout must match the native library exactly.
@@ -110,3 +113,4 @@ Module Mid2250
     ' <- -1 returned if failed.
     Public Declare Function SN_StopRecord Lib "mid2250" (ByVal boardnum As Integer) As Integer
 End Module
+End Namespace
