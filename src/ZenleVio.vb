@@ -304,25 +304,24 @@ Public Class ZenleVio
                     End If
                     Dim Bitmap As Bitmap
                     Dim newBitmap As Bitmap
-                    Dim pinnedBuffer As GCHandle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
-                    ' The Bitmap reads straight from the pinned array without copying, so the pin
-                    ' must stay until the scaled copy on the next line exists. Stride 2160 is 720
-                    ' pixels times 3 bytes, so the frame uses 720*480*3 = 1,036,800 bytes of the
-                    ' buffer.
-                    Bitmap = New Bitmap(720, 480, 2160, System.Drawing.Imaging.PixelFormat.Format24bppRgb, pinnedBuffer.AddrOfPinnedObject())
-                    ' Scales 720x480 down to 640x480 and copies the pixels, which makes freeing
-                    ' the pinned buffer afterwards allowed.
+                    ' The frame is copied into a Bitmap of its own, as Mono's GDI+ can't read a
+                    ' 24bpp Bitmap built over the caller's memory. Stride 2160 is 720 pixels times
+                    ' 3 bytes, so the frame uses 720*480*3 = 1,036,800 bytes of the buffer.
+                    Bitmap = New Bitmap(720, 480, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+                    Dim bmData As System.Drawing.Imaging.BitmapData = Bitmap.LockBits(New Rectangle(0, 0, 720, 480), System.Drawing.Imaging.ImageLockMode.WriteOnly, Bitmap.PixelFormat)
+                    Marshal.Copy(buffer, 0, bmData.Scan0, 2160 * 480)
+                    Bitmap.UnlockBits(bmData)
+                    ' The DIB's rows run bottom-up. Flipped before scaling, as Mono's GDI+ doesn't
+                    ' flip a bitmap that has been drawn on.
+                    Bitmap.RotateFlip(RotateFlipType.RotateNoneFlipY)
+                    ' Scales 720x480 down to 640x480 and copies the pixels.
                     newBitmap = New Bitmap(Bitmap, 640, 480)
                     Dim cropArea As New Rectangle(0, 0, 640, 480)
-                    newBitmap.RotateFlip(RotateFlipType.RotateNoneFlipY)
                     ' The crop rectangle covers the whole 640x480 image, so this gives an
                     ' independent 24bpp copy rather than a smaller region.
                     bmpImage = newBitmap.Clone(cropArea, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
                     newBitmap = Nothing
                     Bitmap = Nothing
-                    ' Free only after every bitmap built over the buffer address has been copied
-                    ' from.
-                    pinnedBuffer.Free()
 
                 Case CameraType.ctDFK
                     ' Adds a fixed 100 ms to every DFK capture.
@@ -353,13 +352,16 @@ Public Class ZenleVio
                 Return CameraError.NotInit
             End If
             ' In both branches the Sensoray stream is restarted with MPEG-4 at giBitRate and video
-            ' rendering on. Only the live branch closes the device first.
+            ' rendering on. Only the live branch closes and reopens the device first.
             If bLive = True Then
                 'need to enable overlay for live image
                 Select Case gFrameGrabberType
                     Case CameraType.ctSensoray2250
                         SN_StopStream(0)
                         SN_Close()
+                        If SN_Open() <> 0 Then
+                            Return (CameraError.InitFailure)
+                        End If
                         If SN_SetOpMode(MID2250_OPMODE.MID2250_OPMODE_NORMAL, 0) <> 0 Then
                             Return (CameraError.InitFailure)
                         End If
