@@ -12,7 +12,7 @@ Namespace LayerCount
 ''' </summary>
 Module Mid2250
 	'MID2250_SOURCE defines the input sources.
-	Enum MID2250_VIDSYS
+	Enum MID2250_SOURCE
 		''' <summary>
 		''' Members take the implicit values 0, 1 and 2 and reach the library as plain integers, so
 		''' inserting or reordering members changes what the board receives. MID2250_SOURCE_NUM is
@@ -104,7 +104,7 @@ Module Mid2250
     ' Returns MID2250_ERROR_INVALIDBOARDNUM (0x1017)
     ' Returns GENERIC_ERROR_HWERROR				(0xE000) if low level hardware error occurs.
     ' Stopped by User or SN_StopRecord
-    Public Declare Function SN_StartRecord Lib "mid2250" (ByRef filename As String, ByVal size As Integer, ByVal breakrec As Integer, ByVal boardnum As Integer) As Integer
+    Public Declare Function SN_StartRecord Lib "mid2250" (ByVal filename As String, ByVal size As Integer, ByVal breakrec As Integer, ByVal boardnum As Integer) As Integer
 
 
     ' SN_StopRecord stop recording.
