@@ -147,22 +147,27 @@ Public Class ZenleVio
                     End If
                     iError = SN_SetSource(MID2250_SOURCE.MID2250_SOURCE_COMPOSITE_0, 0)
                     If iError <> 0 Then
+                        SN_Close()
                         Return (CameraError.InitFailure)
                     End If
                     iError = SN_SetVidSys(MID2250_VIDSYS.MID2250_VIDSYS_NTSC, 0)
                     If iError <> 0 Then
+                        SN_Close()
                         Return (CameraError.InitFailure)
                     End If
                     iError = SN_SetEncodeType(MID2250_ENCODING.MID2250_ENCODE_MPEG2, 0)
                     If iError <> 0 Then
+                        SN_Close()
                         Return (CameraError.InitFailure)
                     End If
                     iError = SN_StartStream(0)
                     If iError <> 0 Then
+                        SN_Close()
                         Return (CameraError.InitFailure)
                     End If
                     iError = SN_SetFrameFilter(0, 0)
                     If iError <> 0 Then
+                        SN_Close()
                         Return (CameraError.InitFailure)
                     End If
                     gbInit = True
@@ -320,8 +325,8 @@ Public Class ZenleVio
                     ' The crop rectangle covers the whole 640x480 image, so this gives an
                     ' independent 24bpp copy rather than a smaller region.
                     bmpImage = newBitmap.Clone(cropArea, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
-                    newBitmap = Nothing
-                    Bitmap = Nothing
+                    newBitmap.Dispose()
+                    Bitmap.Dispose()
 
                 Case CameraType.ctDFK
                     ' Adds a fixed 100 ms to every DFK capture.
@@ -351,8 +356,8 @@ Public Class ZenleVio
             If gbInit = False Then
                 Return CameraError.NotInit
             End If
-            ' In both branches the Sensoray stream is restarted with MPEG-4 at giBitRate and video
-            ' rendering on. Only the live branch closes and reopens the device first.
+            ' In both branches the Sensoray stream is restarted with MPEG-4 at giBitRate, with video
+            ' rendering on only when live. Only the live branch closes and reopens the device first.
             If bLive = True Then
                 'need to enable overlay for live image
                 Select Case gFrameGrabberType
@@ -392,7 +397,7 @@ Public Class ZenleVio
                         If SN_SetBitrate(giBitRate, 0) <> 0 Then
                             Return (CameraError.InitFailure)
                         End If
-                        If SN_SetRenderVideo(True, 0) <> 0 Then
+                        If SN_SetRenderVideo(False, 0) <> 0 Then
                             Return (CameraError.InitFailure)
                         End If
                         If SN_StartStream(0) <> 0 Then
