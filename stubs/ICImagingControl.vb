@@ -90,6 +90,7 @@ Namespace TIS.Imaging
                 Throw New InvalidOperationException("The live video is not running.")
             End If
             Using picture As Image = Image.FromFile(mDevice.FilePath)
+                ImageActiveBuffer.Bitmap?.Dispose()
                 ImageActiveBuffer.Bitmap = New Bitmap(picture)
             End Using
         End Sub
