@@ -259,14 +259,10 @@ Public Class ZenleVio
 
     Public Function GetImage(ByVal iBrightness As Short, ByVal dContrast As Double, ByVal iChannel As Short, ByRef bmpImage As Bitmap, ByRef sImage As MemoryStream, ByRef CameraStatus As Integer, Optional ByVal sTempFilePathOnly As String = Nothing) As CameraError
         Dim bmih As New BITMAPINFOHEADER ' Create info header structure
-        Dim pszName As Char()
-        Dim rgbim2(14) As Byte
-        pszName = New Char(255) {}
         ' 1,105,920 bytes, the same value passed as iBytesFilled below, leaving room beyond the
         ' 1,036,800 bytes the 720x480 24bpp bitmap reads.
         Dim buffer As Byte() = New Byte(1105921 - 1) {}
         Dim RetError As CameraError
-        Dim cFrameBuffer As Char() = New Char(2359296) {}
         RetError = CameraError.None
 
         Try
@@ -546,7 +542,7 @@ Public Class ZenleVio
 
                 Dim learnOptions As New LearnColorPatternOptions(LearnMode.All, ImageFeatureMode.ColorAndShape)
                 ' The template is learned again on every call, with colour and shape features.
-                Analysis.Algorithms.LearnColorPattern(CType(NIVision2.Image, VisionImage), learnOptions)
+                Analysis.Algorithms.LearnColorPattern(NIVision2.Image, learnOptions)
                 Dim pmResultsArray As Collections.ObjectModel.Collection(Of PatternMatch)
                 Dim matchOptions As New MatchColorPatternOptions
                 matchOptions.MatchMode = MatchMode.ShiftInvariant
@@ -561,7 +557,7 @@ Public Class ZenleVio
                 matchOptions.SearchStrategy = SearchStrategy.Conservative
                 matchOptions.SubpixelAccuracy = bSubPixel
                 ' The search area is whatever ROI the first viewer currently holds.
-                pmResultsArray = Analysis.Algorithms.MatchColorPattern(CType(NIVision.Image, VisionImage), CType(NIVision2.Image, VisionImage), matchOptions, NIVision.Roi)
+                pmResultsArray = Analysis.Algorithms.MatchColorPattern(NIVision.Image, NIVision2.Image, matchOptions, NIVision.Roi)
                 NumberOfMatches = pmResultsArray.Count
                 ' With no match, XPos, YPos and dReturnScore keep their previous values; callers
                 ' must check NumberOfMatches first.
