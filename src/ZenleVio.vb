@@ -261,7 +261,7 @@ Public Class ZenleVio
         Dim bmih As New BITMAPINFOHEADER ' Create info header structure
         ' 1,105,920 bytes, the same value passed as iBytesFilled below, leaving room beyond the
         ' 1,036,800 bytes the 720x480 24bpp bitmap reads.
-        Dim buffer As Byte() = New Byte(1105921 - 1) {}
+        Dim buffer As Byte() = New Byte(1105920) {}
         Dim RetError As CameraError
         RetError = CameraError.None
 
@@ -293,10 +293,10 @@ Public Class ZenleVio
 
                     ' Tried twice. CameraStatus receives the raw result code of the last attempt;
                     ' only the Sensoray path sets it.
-                    iError = SN_GetFrame(iBytesFilled, buffer, bmih, 1, 0)
+                    iError = SN_GetFrame(iBytesFilled, buffer, bmih, LayerCount.MID2250_SEQMODE.MID2250_SEQMODE_DEFAULT, 0)
                     CameraStatus = iError
                     If iError <> 0 Then
-                        iError = SN_GetFrame(iBytesFilled, buffer, bmih, 1, 0)
+                        iError = SN_GetFrame(iBytesFilled, buffer, bmih, LayerCount.MID2250_SEQMODE.MID2250_SEQMODE_DEFAULT, 0)
                         CameraStatus = iError
                         If iError <> 0 Then
                             gbGettingImage = False
