@@ -259,8 +259,8 @@ Public Class ZenleVio
 
     Public Function GetImage(ByVal iBrightness As Short, ByVal dContrast As Double, ByVal iChannel As Short, ByRef bmpImage As Bitmap, ByRef sImage As MemoryStream, ByRef CameraStatus As Integer, Optional ByVal sTempFilePathOnly As String = Nothing) As CameraError
         Dim bmih As New BITMAPINFOHEADER ' Create info header structure
-        ' 1,105,920 bytes, the same value passed as iBytesFilled below, leaving room beyond the
-        ' 1,036,800 bytes the 720x480 24bpp bitmap reads.
+        ' Upper bound 1,105,920, the same value passed as iBytesFilled below, leaving room beyond
+        ' the 1,036,800 bytes the 720x480 24bpp bitmap reads.
         Dim buffer As Byte() = New Byte(1105920) {}
         Dim RetError As CameraError
         RetError = CameraError.None
